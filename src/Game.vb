@@ -25,9 +25,20 @@ Public Class Game
     Dim mysound As SoundEffect
     Dim backgroundTexture As Texture2D
 
+    Public Sub New()
+        graphics = New GraphicsDeviceManager(Me)
+        Content.RootDirectory = "Content"
+    End Sub
+
  
 
     Protected Overrides Sub Initialize()
+        ' Both balls start at 100 px/s on the same diagonal, heading for each other.
+        XSpeed = 100
+        YSpeed = 100
+        spriteSpeed = New Vector2(XSpeed, YSpeed)
+        spriteSpeed2 = -spriteSpeed
+        spritePos2 = New Vector2(400, 400)
 
         MyBase.Initialize()
 
